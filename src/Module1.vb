@@ -100,6 +100,7 @@ ErrPort:
 
         ' Polls every 10 ms for a full 7-byte reply and gives up after about 50 polls, roughly 500
         ' ms.
+        m = IdCmd
         Do While Form2.SerialPort1.BytesToRead < 7
             System.Threading.Thread.Sleep(10)
             j = j + 1
@@ -110,7 +111,6 @@ ErrPort:
             Form2.SerialPort1.DiscardInBuffer()
             RecvCom = False
         ElseIf Form2.SerialPort1.BytesToRead >= 7 Then
-            m = IdCmd
             Form2.SerialPort1.Read(RcvStr, 0, 7)
             Form2.TextBoxResp.Text() = DecResp(RcvStr, m)
             RecvCom = True
