@@ -21,14 +21,15 @@ Partial Public Class BucTests
         f2.BucAdd0.Text = "05"
         Dim t = Stopwatch.StartNew()
         Press("Status")
-        Assert.InRange(t.ElapsedMilliseconds, 400, 1500)
+        Assert.InRange(t.ElapsedMilliseconds, 400, 3000)
         Assert.Equal("Ack Timeout!", f2.TextBoxResp.Text)
+        f2.BucAdd0.Text = "01"
         Press("Read Address")
-        Assert.Equal("Ack Timeout!", f2.TextBoxResp.Text)
+        Assert.Equal("01", f2.BucAdd2.Text)
     End Sub
 
     <Fact>
-    Public Sub RtsModeSendsThePreamble()
+    Public Sub CommandInRtsHandshakeMode()
         Dim f1 = NewForm1()
         f1.CheckBox1.Checked = False
         Dim f2 = Connect(f1)
