@@ -76,6 +76,10 @@ Public Class Form2
         For Each b In Commands : b.Enabled = True : Next
     End Sub
 
+    Private Sub Form2_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
+        SerialPort1.Close()
+    End Sub
+
     Private Sub Rpt_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Rpt.CheckedChanged
         If Rpt.Checked Then StartLog()
     End Sub

@@ -42,8 +42,9 @@ Module Module1
 
             Call InitIndex()
             On Error GoTo ErrPort
-            ' A new SerialPort replaces the previous one on each call, using 9600 baud, 8 data
-            ' bits, no parity and 1 stop bit.
+            ' A new SerialPort replaces the previous one, closed first, on each call, using 9600
+            ' baud, 8 data bits, no parity and 1 stop bit.
+            If Form2.SerialPort1.IsOpen Then Form2.SerialPort1.Close()
             Form2.SerialPort1 = New System.IO.Ports.SerialPort
             Form2.SerialPort1.PortName = Form1.ComboBox1.Text()
             Form2.SerialPort1.BaudRate = 9600
@@ -155,12 +156,8 @@ ErrPort:
         End If
 
         Form2.SerialPort1.Write(tmp2, 0, tmp2.Length)
-        ' The reply is read only if the write buffer is already empty. Otherwise False is returned
-        ' without reading.
-        If Form2.SerialPort1.BytesToWrite = 0 Then
-            Return RecvCom()  'Wait Ack
-        End If
-        Return False
+        ' The reply is waited for even while the frame is still leaving the write buffer.
+        Return RecvCom()  'Wait Ack
     End Function
 #End Region
 #Region "Decode Resp --------------------------------"
@@ -171,13 +168,12 @@ ErrPort:
             ' Errors in any step are skipped and decoding continues with the next statement.
             On Error Resume Next
             ' A zero first byte is treated as no reply, so a real reply starting with 0 is also
-            ' reported as a timeout. When Rpt is unchecked, only a newline is appended to
-            ' Status.csv.
+            ' reported as a timeout.
             If Resp(0) = 0 Then
                 If Form2.Rpt.Checked = True Then
-                    Resp2 = "Response Timeout.Command Id= " & (Id + 1).ToString & "," & Format(Now(), "MM/d/yyyy,hh:mm:ss")
+                    Resp2 = "Response Timeout.Command Id= " & (Id + 1).ToString & "," & Format(Now(), "MM/d/yyyy,HH:mm:ss")
+                    WriteLog(Resp2 & vbNewLine)
                 End If
-                WriteLog(Resp2 & vbNewLine)
                 Return "Response Timeout!"
             End If
 
@@ -337,8 +333,8 @@ ErrPort:
             If Form2.Rpt.Checked = True Then
                 ' The log row always takes Dat01 to Dat09 in StartLog's header order. For replies
                 ' that do not update them, the last shown status is repeated.
-                Resp2 = Form2.Dat01.Text & "," & Form2.Dat02.Text & "," & Form2.Dat03.Text & "," & Form2.Dat04.Text & "," & Form2.Dat05.Text & "," & Form2.Dat06.Text & "," & Form2.Dat07.Text & "," & Form2.Dat08.Text & "," & Form2.Dat09.Text & "," & Format(Now(), "MM/d/yyyy,hh:mm:ss")
-                Dim Resp1 As String = Resp(0) & "," & Resp(1) & "," & Resp(2) & "," & Resp(3) & "," & Resp(4) & "," & Resp(5) & "," & Resp(6) & "," & CStr(Format(Now(), "MM/d/yyyy,hh:mm:ss"))
+                Resp2 = Form2.Dat01.Text & "," & Form2.Dat02.Text & "," & Form2.Dat03.Text & "," & Form2.Dat04.Text & "," & Form2.Dat05.Text & "," & Form2.Dat06.Text & "," & Form2.Dat07.Text & "," & Form2.Dat08.Text & "," & Form2.Dat09.Text & "," & Format(Now(), "MM/d/yyyy,HH:mm:ss")
+                Dim Resp1 As String = Resp(0) & "," & Resp(1) & "," & Resp(2) & "," & Resp(3) & "," & Resp(4) & "," & Resp(5) & "," & Resp(6) & "," & CStr(Format(Now(), "MM/d/yyyy,HH:mm:ss"))
                 WriteLog(Resp2 & vbNewLine)
             End If
 

@@ -60,6 +60,12 @@ Partial Public Class BucTests
         Assert.True(f2.Visible)
         Assert.True(f2.SerialPort1.IsOpen)
         Assert.Equal({"01", "01", "01", "Forward", "01", "01"}, {f2.BucAdd0.Text, f2.BucAdd1.Text, f2.IdAtt.Text, f2.IdPM.Text, f2.IdPS.Text, f2.IdTemp.Text})
+        ' Connecting again, or closing Form2's window, lets go of the open port.
+        Dim old = f2.SerialPort1
+        App.Forms.Form1.Button1.PerformClick()
+        Assert.False(old.IsOpen)
+        f2.Close()
+        Assert.False(f2.SerialPort1.IsOpen)
     End Sub
 
     <Fact>
