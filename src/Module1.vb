@@ -127,35 +127,28 @@ ErrPort:
     End Function
 
     Function SendCom(ByVal Comnd As String, Optional ByVal Id As Boolean = True) As Boolean
-        Dim tmp As Integer
-
         If Not Form2.SerialPort1.IsOpen Then Form2.SerialPort1.Open()
 
-        tmp = Form2.SerialPort1.BytesToRead
-        tmp = Form2.SerialPort1.BytesToRead
-
-        Dim Str1 = CHex2Byte(Comnd, Id)
-
         Dim j As Integer = 0
-        Dim InputByte() As Byte = Str1
-        Dim tmp2() As Byte
+        Dim InputByte() As Byte = CHex2Byte(Comnd, Id)
+        Dim OutputByte() As Byte
 
         If IFmode Then
-            tmp2 = InputByte
+            OutputByte = InputByte
         Else
             ' Two zero bytes are sent ahead of the frame in RTS handshake mode. Example: a 7-byte
             ' frame is written as 9 bytes.
-            ReDim tmp2(InputByte.Length + 1)
+            ReDim OutputByte(InputByte.Length + 1)
             For j = 0 To InputByte.Length + 1
                 If j < 2 Then
-                    tmp2(j) = 0
+                    OutputByte(j) = 0
                 Else
-                    tmp2(j) = InputByte(j - 2)
+                    OutputByte(j) = InputByte(j - 2)
                 End If
             Next
         End If
 
-        Form2.SerialPort1.Write(tmp2, 0, tmp2.Length)
+        Form2.SerialPort1.Write(OutputByte, 0, OutputByte.Length)
         ' The reply is waited for even while the frame is still leaving the write buffer.
         Return RecvCom()  'Wait Ack
     End Function
