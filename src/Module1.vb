@@ -192,8 +192,8 @@ ErrPort:
                                 Form2.Dat05.Text = DecAlarm((((Resp(4) Mod 4) - (Resp(4) Mod 2)) >> 1), Form2.Dat05, 7)
                                 Form2.Dat06.Text = DecAlarm((((Resp(4) Mod 8) - (Resp(4) Mod 4)) >> 2), Form2.Dat06, 8)
                                 Form2.Dat07.Text = DecAlarm((((Resp(4) Mod 16) - (Resp(4) Mod 8)) >> 3), Form2.Dat07, 4)
-                                Form2.Dat08.Text = DecPowClass(Fix(Resp(4) >> 4))
-                                Form2.Dat09.Text = Fix(Resp(5) >> 4)
+                                Form2.Dat08.Text = DecPowClass(Resp(4) >> 4)
+                                Form2.Dat09.Text = Resp(5) >> 4
 
                                 ' Bit 3 set shows Transmit On, and the same bit reads "Mute Off"
                                 ' in Dat07.
@@ -224,8 +224,8 @@ ErrPort:
                         Form2.Dat05.Text = DecAlarm((((Resp(4) Mod 4) - (Resp(4) Mod 2)) >> 1), Form2.Dat05, 7)
                         Form2.Dat06.Text = DecAlarm((((Resp(4) Mod 8) - (Resp(4) Mod 4)) >> 2), Form2.Dat06, 8)
                         Form2.Dat07.Text = DecAlarm((((Resp(4) Mod 16) - (Resp(4) Mod 8)) >> 3), Form2.Dat07, 4)
-                        Form2.Dat08.Text = DecPowClass(Fix(Resp(4) >> 4))
-                        Form2.Dat09.Text = Fix(Resp(5) >> 4)
+                        Form2.Dat08.Text = DecPowClass(Resp(4) >> 4)
+                        Form2.Dat09.Text = Resp(5) >> 4
 
                         If (Resp(4) Mod 16) - (Resp(4) Mod 8) = 8 Then
                             Form2.SwLabel.Visible = True
@@ -327,7 +327,6 @@ ErrPort:
                 ' The log row always takes Dat01 to Dat09 in StartLog's header order. For replies
                 ' that do not update them, the last shown status is repeated.
                 Resp2 = Form2.Dat01.Text & "," & Form2.Dat02.Text & "," & Form2.Dat03.Text & "," & Form2.Dat04.Text & "," & Form2.Dat05.Text & "," & Form2.Dat06.Text & "," & Form2.Dat07.Text & "," & Form2.Dat08.Text & "," & Form2.Dat09.Text & "," & Format(Now(), "MM/d/yyyy,HH:mm:ss")
-                Dim Resp1 As String = Resp(0) & "," & Resp(1) & "," & Resp(2) & "," & Resp(3) & "," & Resp(4) & "," & Resp(5) & "," & Resp(6) & "," & CStr(Format(Now(), "MM/d/yyyy,HH:mm:ss"))
                 WriteLog(Resp2 & vbNewLine)
             End If
 
@@ -335,11 +334,9 @@ ErrPort:
             Dim Byte2hexStr() As String
             Dim Out As String
             Dim i As Integer
-            Dim k As Integer
-            k = 1
             ' One slot per reply byte. The loop fills all but the last, and the last slot holds
             ' only the checksum verdict.
-            ReDim Byte2hexStr(Resp.GetLength(0) - k)
+            ReDim Byte2hexStr(Resp.GetLength(0) - 1)
             For i = 0 To UBound(Byte2hexStr, 1) - 1
                 ' Adding 256 forces three hex digits so Mid keeps two with a leading zero.
                 ' Example: 0A becomes "10A", shown as "0A".
