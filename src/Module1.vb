@@ -406,11 +406,10 @@ ErrPort:
         Form2.IdTemp.Text = "01"
     End Sub
     Private Function CHex2Byte(ByVal strCom As String, Optional ByVal Id As Boolean = True)
-        Dim cs2 As Integer = 0
         ' Tokens must be separated by exactly one space and each must be valid hex. A doubled
         ' space yields an empty token, which Convert.ToInt32 rejects with an exception.
         Dim tcmd As String() = Split(strCom, " ")
-        Dim tcmdb((CInt(tcmd.Length + CInt(cs2) + 1) - 1)) As Byte
+        Dim tcmdb(tcmd.Length) As Byte
         Dim i As Integer = 0
         Dim d As String
         For Each d In tcmd
@@ -422,9 +421,6 @@ ErrPort:
         ' The checksum byte goes in the extra slot after the parsed tokens. Example: "01 02 03 04
         ' 05 06" becomes seven bytes ending in 15 hex.
         tcmdb(i) = Cs(tcmd)
-        If Id Then
-
-        End If
         Return tcmdb
 
     End Function
