@@ -434,9 +434,9 @@ ErrPort:
         Next
 
 ErrOut:
-        ' Same as acc Mod 256 for a non-negative sum. With fewer than six tokens the out-of-range
-        ' index jumps here, so the checksum covers only the tokens present.
-        Return acc - 256 * Fix(acc / 256)
+        ' With fewer than six tokens the out-of-range index jumps here, so the checksum covers only
+        ' the tokens present.
+        Return acc Mod 256
     End Function
     Private Function Csf(ByVal d() As Byte)
         Dim acc As Integer = 0
@@ -444,11 +444,11 @@ ErrOut:
         On Error GoTo ErrOut
 
         For i = 0 To 5
-            acc = acc + CInt(d(i))
+            acc = acc + d(i)
         Next
 
 ErrOut:
-        Return acc - 256 * Fix(acc / 256)
+        Return acc Mod 256
     End Function
 
     ''' <summary>
