@@ -589,14 +589,13 @@ ErrOut:
 
         Dim strCsvPath = My.Computer.FileSystem.SpecialDirectories.Desktop
         ' AppendAllText creates Status.csv on the desktop if it is missing.
-        System.IO.File.AppendAllText(My.Computer.FileSystem.SpecialDirectories.Desktop + "\Status.csv", Resp)
+        System.IO.File.AppendAllText(strCsvPath + "\Status.csv", Resp)
     End Sub
     Public Sub StartLog()
-        Dim Out As String = Nothing
-        Out = "Addr,Power,Tsens,Talarm,LoStat,Chksum,MuteCtr,PowCls,SVer,Date,Time" & vbNewLine
+        Dim Out As String = "Addr,Power,Tsens,Talarm,LoStat,Chksum,MuteCtr,PowCls,SVer,Date,Time" & vbNewLine
         Dim strCsvPath = My.Computer.FileSystem.SpecialDirectories.Desktop
         ' The header is appended on every call, so repeated starts add repeated header rows.
-        System.IO.File.AppendAllText(My.Computer.FileSystem.SpecialDirectories.Desktop + "\Status.csv", Out)
+        System.IO.File.AppendAllText(strCsvPath + "\Status.csv", Out)
     End Sub
 
 
