@@ -358,9 +358,9 @@ ErrPort:
     Function GetTemp(ByVal t As Byte) As String
         ' The byte is a signed two's-complement temperature. Example: 250 gives -6.
         If t < 128 Then
-            Return Format(CDbl(t), "#0")
+            Return Format(t, "#0")
         Else
-            Return Format(CDbl(t - 256), "#0")
+            Return Format(t - 256, "#0")
         End If
     End Function
 
